@@ -122,7 +122,7 @@ Friend Class fIncSenha
 
             sSenha = ""
 
-            UserIdBox.Text = oLGN.UsrID
+            UserIdBox.Text = oLGN.UserId
 
         Catch excThrown As Exception
 

@@ -62,7 +62,7 @@ Friend Class fLogin
             Exit Sub
         End If
 
-        CRLgnMgrLib.oLGN.UsrID = UserIdTextBox.Text
+        CRLgnMgrLib.oLGN.UserId = UserIdTextBox.Text
         CRLgnMgrLib.oLGN.UsrSenha = PasswordTextBox.Text
         ' Rewritten here so the confirmed login carries the box's final state.
         CRLgnMgrLib.oLGN.SysAdmin = fSysAdmin
@@ -104,7 +104,7 @@ Friend Class fLogin
         '=========================================
 
         If CRLgnMgrLib.oLGN.FixaUsuario Then UserIdTextBox.Enabled = False
-        UserIdTextBox.Text = CRLgnMgrLib.oLGN.UsrID
+        UserIdTextBox.Text = CRLgnMgrLib.oLGN.UserId
         PasswordTextBox.Text = ""
 
         If CRLgnMgrLib.oLGN.Gerenciador Then

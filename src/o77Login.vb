@@ -957,7 +957,7 @@ TrataErro:
 			
 			lRetornoLoc = CShort(CR_fGetParametrosSistema(0, "", 0, 6, lRetorno))
 			If lRetorno = "CST0139" Or lRetorno = "CST0106" Then
-				fLogin.txUsrID.MaxLength = 64
+				fLogin.UserIdTextBox.MaxLength = 64
 			End If
 			
 			fLogin.Show(1, Nothing)

@@ -1,0 +1,29 @@
+Option Strict On
+Option Explicit On
+
+Namespace My.Resources
+
+    ''' <summary>
+    ''' The project's resources (My Project/Resources.resx): splash, fLogin's background.
+    ''' </summary>
+    <Global.Microsoft.VisualBasic.HideModuleName()>
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("TelviVik.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend ReadOnly Property splash() As System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("splash"), System.Drawing.Bitmap)
+            End Get
+        End Property
+    End Module
+End Namespace
