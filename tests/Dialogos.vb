@@ -69,11 +69,13 @@ Public Class Dialogos
         mUltimo = f
         Dim tipo As String = f.GetType().Name
         If tipo = "MessageBoxForm" Then Mensagens.Add(TextoDaMensagem(f))
+        ' The answer is posted, not run here, so that a dialog it opens gets its own answer.
         If mPassos.Count > 0 AndAlso mPassos.Peek().Key = tipo Then
-            mPassos.Dequeue().Value.Invoke(f)
+            Dim acao As Action(Of Form) = mPassos.Dequeue().Value
+            f.BeginInvoke(Sub() acao(f))
         Else
             Inesperados.Add(tipo & " " & f.Text)
-            f.DialogResult = DialogResult.Cancel
+            f.BeginInvoke(Sub() f.DialogResult = DialogResult.Cancel)
         End If
     End Sub
 

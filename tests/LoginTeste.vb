@@ -34,9 +34,14 @@ Public MustInherit Class LoginTeste
 
     ''' <summary>The password encoded with the library's own encoding.</summary>
     Protected Function Codifica(ByVal senha As String) As String
+        Return New o77Login With {.Conexao = AdoConexao()}.LGN_fEncriptaSenha25(senha)
+    End Function
+
+    ''' <summary>An open connection as the suite's programs hand it in.</summary>
+    Protected Function AdoConexao() As ADODB.Connection
         Dim cnx As New ADODB.Connection
         cnx.Open(Conexao)
-        Return New o77Login With {.Conexao = cnx}.LGN_fEncriptaSenha25(senha)
+        Return cnx
     End Function
 
     ''' <summary>Whether an encoded password is that of the plain one.</summary>
@@ -72,6 +77,16 @@ Public MustInherit Class LoginTeste
 
     Protected Function Valor(ByVal sql As String, ParamArray valores() As Object) As Object
         Return Comando(sql, valores).ExecuteScalar()
+    End Function
+
+    Protected Function Valores(ByVal sql As String) As List(Of Object)
+        Dim lidos As New List(Of Object)
+        Using r As Data.IDataReader = Comando(sql, {}).ExecuteReader()
+            While r.Read()
+                lidos.Add(r(0))
+            End While
+        End Using
+        Return lidos
     End Function
 
     Private Function Comando(ByVal sql As String, ByVal valores() As Object) As OdbcCommand
