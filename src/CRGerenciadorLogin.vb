@@ -78,7 +78,6 @@ Public Class CRGerenciadorLogin
         Dim LoginGerenInterno As o77Login
 
         If fMakeConexao() Then
-            oPerfil = Nothing
             If mCon Is Nothing Then
                 lRet = oErr.CR_ExibeErros(1005, "", 16, "LgnMgr: LoginGerenciadorInterno", 1)
                 Exit Function
