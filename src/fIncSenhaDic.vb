@@ -70,7 +70,7 @@ Friend Class fIncSenhaDic
         Else
             lblMsgSenha.Caption = "Digite uma senha de " & iTamSenha & " a 10 caracteres."
         End If
-        If oLGN.LGN_fGetOpcaoModulo(9, 8, sOpc) Then
+        If LGN.LGN_fGetOpcaoModulo(9, 8, sOpc) Then
             If IsNumeric6(sOpc) Then
                 If CShort(sOpc) = 1 Then
                     lblDescricao.Text = "Obrigatório alternar entre letras maiúsculas, minúsculas, números e caracteres especiais."
