@@ -7,7 +7,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 mode=${1:-test}
 
-pkgs="mono-complete xvfb matchbox-window-manager unixodbc odbc-postgresql postgresql locales"
+pkgs="mono-complete xvfb matchbox-window-manager fonts-crosextra-carlito unixodbc odbc-postgresql postgresql locales"
 missing=$(for p in $pkgs; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -qq

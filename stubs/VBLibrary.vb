@@ -220,14 +220,8 @@ Namespace VBLibrary
             End Set
         End Property
 
+        ' VB6 right-to-left reading order; it changes nothing on a system without bidirectional text.
         Public Shadows Property RightToLeft As Boolean
-            Get
-                Return MyBase.RightToLeft = System.Windows.Forms.RightToLeft.Yes
-            End Get
-            Set(ByVal value As Boolean)
-                MyBase.RightToLeft = If(value, System.Windows.Forms.RightToLeft.Yes, System.Windows.Forms.RightToLeft.No)
-            End Set
-        End Property
     End Class
 
     Public Class VB6PictureBox
