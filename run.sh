@@ -36,5 +36,5 @@ fi
 
 dotnet build tests -v q -nologo
 xvfb-run -a -s "-screen 0 1024x768x24" sh -c \
-  'matchbox-window-manager -use_titlebar no & sleep 1; dotnet test tests --no-build; rc=$?; kill $!; exit $rc' | tee /tmp/telvivik-test.log
+  'matchbox-window-manager -use_titlebar no & sleep 1; dotnet test tests --no-build -- RunConfiguration.TestSessionTimeout=1800000; rc=$?; kill $!; exit $rc' | tee /tmp/telvivik-test.log
 grep -o 'Failed: *[0-9]*, Passed: *[0-9]*' /tmp/telvivik-test.log | awk '{ print "tests: " $4 " passed, " $2+0 " failed" }'
