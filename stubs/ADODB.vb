@@ -18,8 +18,6 @@ Namespace ADODB
         Public Property CursorLocation As CursorLocationEnum = CursorLocationEnum.adUseServer
 
         Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal UserID As String = "", Optional ByVal Password As String = "", Optional ByVal Options As Integer = -1)
-            If UserID <> "" Then ConnectionString &= ";UID=" & UserID
-            If Password <> "" Then ConnectionString &= ";PWD=" & Password
             mOdbc = New OdbcConnection(ConnectionString) With {.ConnectionTimeout = ConnectionTimeout}
             mOdbc.Open()
         End Sub

@@ -9,8 +9,8 @@ Imports System.Text.RegularExpressions
 Namespace CRSql80
 
     Public Class CRSql
-        Private Shared ReadOnly DateMacro As New Regex("^@(\d{1,2})/(\d{1,2})/(\d{4})")
-        Private Shared ReadOnly NumberMacro As New Regex("^%(-?[0-9]+(\.[0-9]+)?)")
+        Private Shared ReadOnly DateMacro As New Regex("\G@(\d{1,2})/(\d{1,2})/(\d{4})")
+        Private Shared ReadOnly NumberMacro As New Regex("\G%(-?[0-9]+(\.[0-9]+)?)")
 
         Public Property CR_DBClasse As Short
         Public ReadOnly Property CR_SQLGerado As String = ""
@@ -23,32 +23,32 @@ Namespace CRSql80
             _CR_MsgErro = ""
             _CR_SQLGerado = pSQL
             While i < pSQL.Length
-                Dim rest As String = pSQL.Substring(i)
-                If rest.StartsWith("$[") Then
+                Dim c As Char = pSQL(i)
+                If c = "$"c AndAlso i + 1 < pSQL.Length AndAlso pSQL(i + 1) = "["c Then
                     Dim fim As Integer = pSQL.IndexOf("]"c, i + 2)
-                    If fim < 0 Then Return Falha("Literal $[ sem ]: " & rest)
+                    If fim < 0 Then Return Falha("Literal $[ sem ]: " & pSQL.Substring(i))
                     sql.Append("'").Append(pSQL.Substring(i + 2, fim - i - 2).Replace("'", "''")).Append("'")
                     i = fim + 1
-                ElseIf rest.StartsWith("@") Then
-                    Dim m As Match = DateMacro.Match(rest)
+                ElseIf c = "@"c Then
+                    Dim m As Match = DateMacro.Match(pSQL, i)
                     If m.Success Then
                         Dim d As Date
                         If Not Date.TryParseExact(m.Value.Substring(1), "d/M/yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return Falha("Data inválida: " & m.Value)
                         sql.Append(d.ToString("\'yyyy-MM-dd\'"))
                         i += m.Length
-                    ElseIf rest.Length = 1 OrElse Not Char.IsDigit(rest(1)) Then
+                    ElseIf i + 1 = pSQL.Length OrElse Not Char.IsDigit(pSQL(i + 1)) Then
                         sql.Append("NULL")
                         i += 1
                     Else
-                        Return Falha("Data inválida: " & rest)
+                        Return Falha("Data inválida: " & pSQL.Substring(i))
                     End If
-                ElseIf rest.StartsWith("%") Then
-                    Dim m As Match = NumberMacro.Match(rest)
-                    If Not m.Success Then Return Falha("Número inválido: " & rest)
+                ElseIf c = "%"c Then
+                    Dim m As Match = NumberMacro.Match(pSQL, i)
+                    If Not m.Success Then Return Falha("Número inválido: " & pSQL.Substring(i))
                     sql.Append(m.Groups(1).Value)
                     i += m.Length
                 Else
-                    sql.Append(pSQL(i))
+                    sql.Append(c)
                     i += 1
                 End If
             End While
