@@ -45,9 +45,7 @@ Public Class GerenciadorTestes
     Public Sub LoginInterno_FixaOUsuarioEDevolveOPerfil()
         Perfil(1, 1, "1000")
         Usuario("OPER", "abc123", 1)
-        Ui.Login("OPER", "abc123")
-        Dim g As CRGerenciadorLogin = Gerenciador()
-        g.CR_LoginOperador()
+        Dim g As CRGerenciadorLogin = Logado("OPER", "abc123")
         Dim caixa As String = ""
         Ui.Login(Nothing, "abc123", Sub(f) caixa = Dialogos.Caixa(f, "UserIdTextBox").Enabled & " " & Dialogos.Caixa(f, "UserIdTextBox").Text)
 
@@ -82,9 +80,7 @@ Public Class GerenciadorTestes
         Usuario("OPER", "abc123", 1)
         Usuario("OUTRO", "abc123", 1)
         Usuario("CHEFE", "abc123", 2)
-        Ui.Login("OPER", "abc123")
-        Dim g As CRGerenciadorLogin = Gerenciador()
-        g.CR_LoginOperador()
+        Dim g As CRGerenciadorLogin = Logado("OPER", "abc123")
 
         Ui.Login(Nothing, "abc123")
         Assert.Equal("OPER", g.CR_LoginInternoFlexivel("OPER").CR_UserID)

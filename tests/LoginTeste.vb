@@ -32,6 +32,14 @@ Public MustInherit Class LoginTeste
         Return g
     End Function
 
+    ''' <summary>A manager after the user's operator login, as the calls that need an earlier login find it.</summary>
+    Protected Function Logado(ByVal usuario As String, ByVal senha As String) As CRGerenciadorLogin
+        Ui.Login(usuario, senha)
+        Dim g As CRGerenciadorLogin = Gerenciador()
+        g.CR_LoginOperador()
+        Return g
+    End Function
+
     ''' <summary>The password encoded with the library's own encoding.</summary>
     Protected Function Codifica(ByVal senha As String) As String
         Return New o77Login With {.Conexao = AdoConexao()}.LGN_fEncriptaSenha25(senha)

@@ -99,8 +99,7 @@ Public Class OperadorTestes
     Public Sub SessaoAtiva_ReusadaSemDialogo_AteOLogout()
         Perfil(1, 1, "1000")
         Usuario("OPER", "abc123", 1)
-        Ui.Login("OPER", "abc123")
-        Gerenciador().CR_LoginOperador()
+        Logado("OPER", "abc123")
 
         Dim g As CRGerenciadorLogin = Gerenciador()
         Dim p As CRPerfil = g.CR_LoginOperador()

@@ -88,9 +88,7 @@ Public Class SenhaTestes
         Opcao(2, 2)
         Perfil(1, 1, "1000")
         Usuario("OPER", "abc123", 1)
-        Ui.Login("OPER", "abc123")
-        Dim g As CRGerenciadorLogin = Gerenciador()
-        g.CR_LoginOperador()
+        Dim g As CRGerenciadorLogin = Logado("OPER", "abc123")
 
         Dim a As String = g.CR_EncriptaSenha("abc123"), b As String = g.CR_EncriptaSenha("abc123")
         Assert.NotEqual(a, b)
