@@ -387,7 +387,9 @@ CR_Erro:
 
             lRet = .LGN_fBuscaUsuario(pUsrID)
             .UserId = pUsrID
-            If lRet = 3 Then
+            If (lRet = 3 Or lRet = 4) AndAlso .UsrSenhaEnc <> "" AndAlso Not .LGN_fComparaSenhas(.UsrSenhaEnc, .LGN_fEncriptaSenha25(pUsrPWD), 1) Then
+                '** Senha atual incorreta: a comparação abaixo a recusa e conta a tentativa
+            ElseIf lRet = 3 Then
                 '** Senha expirada
                 If oErr.CR_ExibeErros(1044, "", 36, "Login: Valida Usuário", 1) = MsgBoxResult.Yes Then
                     lseSenhaDIC = fSenhaNova()

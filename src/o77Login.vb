@@ -796,9 +796,11 @@ TrataErro:
 				LGN_fBuscaUsuario = 6
 			ElseIf lRc.Fields("SenhaTrocaProxAcesso").Value = 1 Then 
 				' for a primeira vez solicita a troca da senha
+				mlocUsrSenhaEnc = "" & lRc.Fields("Senha").Value
 				LGN_fBuscaUsuario = 3
 				
 			ElseIf CShort(VB6VariantMethods.DateDiff6("d", lRc.Fields("SenhaDataAlteracao").Value, Today, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) > lRc.Fields("SenhaPrazoValidade").Value Then 
+				mlocUsrSenhaEnc = "" & lRc.Fields("Senha").Value
 				LGN_fBuscaUsuario = 4
 			Else
 				mlocUsrSenhaEnc = "" & lRc.Fields("Senha").Value
@@ -977,6 +979,8 @@ TrataErro:
 				Else
 					Continue Do
 				End If
+			ElseIf (lRetornoLoc = 3 Or lRetornoLoc = 4) AndAlso mlocUsrSenhaEnc <> "" AndAlso Not LGN_fComparaSenhas(mlocUsrSenhaEnc, LGN_fEncriptaSenha25(mlocUsrSenha), 1) Then 
+				' senha atual incorreta: a comparação abaixo a recusa e conta a tentativa
 			ElseIf lRetornoLoc = 3 Then 
 				' Sua Senha Esta Vencida. Deseja alteralá agora ?
 				If oErr.CR_ExibeErros(1044, "", 36, "Login: Valida Usuário", 1) = MsgBoxResult.Yes Then
@@ -1230,6 +1234,8 @@ TrataErro:
 					Else
 						Continue Do
 					End If
+				ElseIf (lRetornoLoc = 3 Or lRetornoLoc = 4) AndAlso mlocUsrSenhaEnc <> "" AndAlso Not LGN_fComparaSenhas(mlocUsrSenhaEnc, LGN_fEncriptaSenha25(mlocUsrSenha), 1) Then 
+					' senha atual incorreta: a comparação abaixo a recusa e conta a tentativa
 				ElseIf lRetornoLoc = 3 Then 
 					' Sua Senha Esta Vencida. Deseja alteralá agora ?
 					If oErr.CR_ExibeErros(1044, "", 36, "Login: Valida Usuário", 1) = MsgBoxResult.Yes Then

@@ -33,12 +33,20 @@ Public Class GerenciadorTestes
     Public Sub LoginGerenciador_SemMarcarSysAdmin_EntraOUsuario()
         Perfil(1, 1, "0101")
         Usuario("OPER", "abc123", 1)
-        Ui.Login("OPER", "abc123", Sub(f) Marca(f).Value = VBLibrary.VBRUN.CheckBoxConstants.vbUnchecked)
+        Dim desmarca As Action(Of Form) = Sub(f) Marca(f).Value = VBLibrary.VBRUN.CheckBoxConstants.vbUnchecked
+        Ui.Login("OPER", "abc123", desmarca)
 
         Dim p As CRPerfil = Gerenciador().CR_LoginGerenciador()
 
         Assert.False(p.CR_SysAdmin)
         Assert.Equal({"OPER", "0101"}, {p.CR_UserID, p.CR_UserPrivilegioNivel})
+
+        ' A password to change is changed only after the current one is typed.
+        Exec("UPDATE SIS_USUARIO SET SenhaTrocaProxAcesso = 1")
+        Ui.Login("OPER", "errada", desmarca).Mensagem().Login(Nothing, "abc123").Mensagem(DialogResult.Yes).NovaSenha("nova123")
+        Assert.Equal("OPER", Gerenciador().CR_LoginGerenciador().CR_UserID)
+        Assert.Equal("Senha incorreta!", Ui.Mensagens(0))
+        Assert.True(Confere(Valor("SELECT Senha FROM SIS_USUARIO"), "nova123"))
     End Sub
 
     <Fact>

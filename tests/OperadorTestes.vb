@@ -80,9 +80,11 @@ Public Class OperadorTestes
         Perfil(1, 1, "1000")
         Usuario("OPER", "abc123", 1)
         Exec("UPDATE SIS_USUARIO SET SenhaTrocaProxAcesso = 1, SenhaDataAlteracao = ?", Today.AddDays(-3))
-        Ui.Login("OPER", "abc123").Mensagem(DialogResult.Yes).NovaSenha("nova123")
+        Ui.Login("OPER", "errada").Mensagem().Login(Nothing, "abc123").Mensagem(DialogResult.Yes).NovaSenha("nova123")
 
         Assert.Equal("OPER", Gerenciador().CR_LoginOperador().CR_UserID)
+        Assert.Equal("Senha incorreta!", Ui.Mensagens(0)) ' the current password is checked before the change
+        Assert.Equal(1, Trilha("(Senha Incorreta)"))
         Assert.True(Confere(Usuarios("Senha", "OPER"), "nova123"))
         Assert.Equal({Today, 0S}, {Usuarios("SenhaDataAlteracao", "OPER"), Usuarios("SenhaTrocaProxAcesso", "OPER")})
         Assert.True(Confere(Valor("SELECT SenhaAnterior FROM SIS_USUARIO_HIST_SENHA WHERE Codigo = 'OPER' AND DataAlteracao = ?", Today), "nova123"))
@@ -92,7 +94,7 @@ Public Class OperadorTestes
         Exec("UPDATE SIS_USUARIO SET SenhaDataAlteracao = ?", Today.AddDays(-31))
         Ui.Login("OPER", "nova123").Mensagem(DialogResult.No).Mensagem()
         Assert.Equal("", Gerenciador().CR_LoginOperador().CR_UserID)
-        Assert.Equal("Sua senha está vencida. Deseja alterá-la agora?", Ui.Mensagens(1))
+        Assert.Equal("Sua senha está vencida. Deseja alterá-la agora?", Ui.Mensagens(2))
     End Sub
 
     <Fact>

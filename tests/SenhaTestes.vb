@@ -38,9 +38,14 @@ Public Class SenhaTestes
         Perfil(1, 1, "1000")
         Usuario("OPER", "abc123", 1)
         Exec("UPDATE SIS_USUARIO SET SenhaTrocaProxAcesso = 1")
+        Dim g As CRGerenciadorLogin = Gerenciador()
+        g.CR_NroTentativasAcesso = 3
+        Ui.Mensagem()
+        Assert.Null(g.CR_LoginDicionario(0, AdoConexao(), "OPER", "errada"))
+        Assert.Equal({"Senha incorreta!"}, Ui.Mensagens)
         Ui.Mensagem(DialogResult.Yes).NovaSenha("nova123", form:="fIncSenhaDic")
 
-        Dim p As CRPerfil = Gerenciador().CR_LoginDicionario(0, AdoConexao(), "OPER", "abc123")
+        Dim p As CRPerfil = g.CR_LoginDicionario(0, AdoConexao(), "OPER", "abc123")
 
         Assert.Equal("OPER", p.CR_UserID)
         Assert.True(Confere(Usuarios("Senha"), "nova123"))
