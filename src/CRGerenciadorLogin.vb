@@ -787,10 +787,10 @@ CR_Erro:
         Resume sair_LoginMgr
 
 sair_li:
-        If mRecebeuConexaoAtiva Then
+        If Not mRecebeuConexaoAtiva Then
             If mCon.State Then
                 mCon.Close()
-                mCon = Nothing
+                mConectado = False
             End If
         End If
         GoTo sair_LoginMgr

@@ -50,6 +50,17 @@ Public Class GerenciadorTestes
     End Sub
 
     <Fact>
+    Public Sub LoginGerenciador_Cancelado_DeixaAbertaAConexaoDoChamador()
+        Dim cnx As ADODB.Connection = AdoConexao()
+        Dim g As New CRGerenciadorLogin With {.CR_BDConexao = cnx, .CR_NomeEstacao = "ESTACAO1"}
+        Ui.Cancela("fLogin").Mensagem().Login(Nothing, "adm123").NovaSenha("adm123")
+
+        Assert.Null(g.CR_LoginGerenciador())
+        Assert.Equal(1, cnx.State)
+        Assert.True(g.CR_LoginGerenciador().CR_SysAdmin)
+    End Sub
+
+    <Fact>
     Public Sub LoginInterno_FixaOUsuarioEDevolveOPerfil()
         Perfil(1, 1, "1000")
         Usuario("OPER", "abc123", 1)
