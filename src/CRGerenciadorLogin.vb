@@ -112,7 +112,7 @@ Public Class CRGerenciadorLogin
                         End If
                     End If
 
-                    If pSysAdmin = False Then
+                    If .SysAdmin = False Then
                         oPerfil = .LGN_fBuscaPrivPerfil
                     Else
                         oPerfil.CR_UserNivel = 0

@@ -22,10 +22,10 @@ Friend Class fLogin
             CRLgnMgrLib.oLGN.HabilitaSysAdmin = True '<=== bV1.23
             '---> fCRLgnMgrLib.fLOGIN
         Else
-            UserIdTextBox.Text = ""
+            ' A user fixed at load comes back to the box, which stays locked.
+            UserIdTextBox.Text = IIf(CRLgnMgrLib.oLGN.FixaUsuario, CRLgnMgrLib.oLGN.UserId, "")
             PasswordTextBox.Text = ""
-            ' Unticking re-enables the ID box even when FixaUsuario locked it at load.
-            UserIdTextBox.Enabled = True
+            UserIdTextBox.Enabled = Not CRLgnMgrLib.oLGN.FixaUsuario
             fSysAdmin = False
             UserIdTextBox.SetFocus()
             '<--- fCRLgnMgrLib.fLOGIN                                          '<=== bV1.23

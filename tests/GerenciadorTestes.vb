@@ -90,6 +90,11 @@ Public Class GerenciadorTestes
         Ui.Login(Nothing, "abc123")
         p = g.CR_LoginGerenciadorInterno("OPER", False)
         Assert.Equal({"OPER", "Operador", "0011"}, {p.CR_UserID, p.CR_UserNomeNivel, p.CR_UserPrivilegioNivel})
+
+        ' Unticking SysAdmin brings back the fixed user, whose own profile is returned.
+        Ui.Login(Nothing, "abc123", Sub(f) Marca(f).Value = VBLibrary.VBRUN.CheckBoxConstants.vbUnchecked)
+        p = g.CR_LoginGerenciadorInterno("OPER", True)
+        Assert.Equal({"OPER", "Operador", "0011"}, {p.CR_UserID, p.CR_UserNomeNivel, p.CR_UserPrivilegioNivel})
     End Sub
 
     <Fact>
