@@ -232,7 +232,7 @@ CR_Erro:
     Public WriteOnly Property CR_CodEmpresa() As String
         Set(ByVal Value As String)
             mCodEmpresa = Value
-            oLgnAtivo.CodEmpresa = mCodEmpresa
+            If Not oLgnAtivo Is Nothing Then oLgnAtivo.CodEmpresa = mCodEmpresa
         End Set
     End Property
     Public WriteOnly Property CR_DefUserID() As String

@@ -19,6 +19,7 @@ Public MustInherit Class LoginTeste
         Exec("TRUNCATE SIS_USUARIO, SIS_ADMIN, SIS_PERFIL, SIS_USUARIO_PERFIL, SIS_PERFIL_MODULO, SIS_PERFIL_RESTRICAO, SIS_USUARIO_HIST_SENHA, SIS_OPCAO_MODULO, SIS_TRILHA_EXECUCAO, SIS_ESTACAO_TRABALHO")
         Call New CRLogSvr80.CRLoginServer().Logout()
         CRLgnMgrLib.oLGN = Nothing
+        CRLgnMgrLib.oLgnAtivo = Nothing
         CRLgnMgrLib.LGN = Nothing
     End Sub
 

@@ -20,6 +20,7 @@ Public Class OperadorTestes
         Ui.Login("oper", "abc123")
 
         Dim g As CRGerenciadorLogin = Gerenciador()
+        g.CR_CodEmpresa = "001" ' set up before any login, with no session yet
         Dim p As CRPerfil = g.CR_LoginOperador()
 
         Assert.Equal({"OPER", "Operador", "1010"}, {p.CR_UserID, p.CR_UserNomeNivel, p.CR_UserPrivilegioNivel})
