@@ -252,6 +252,7 @@ CR_Erro:
         If oLGN.SysAdmin = False Then
             oLgnSvr.Logout()
         End If
+        CR_EfetuaLogout = (Err.Number = 0)
 
     End Function
 
@@ -783,7 +784,7 @@ sair_LoginMgr:
         Exit Function
 CR_Erro:
         lRet = oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Login do SysAdmin", 0)
-        oPerfil.CR_UserID = ""
+        If Not oPerfil Is Nothing Then oPerfil.CR_UserID = ""
         Resume sair_LoginMgr
 
 sair_li:
@@ -885,6 +886,7 @@ CR_Erro:
         GC.SuppressFinalize(Me)
     End Sub
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso mConectado AndAlso Not mRecebeuConexaoAtiva Then mCon.Close()
     End Sub
     Private Function fMakeConexao() As Boolean
         On Error GoTo Err_Protect

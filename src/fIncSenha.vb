@@ -91,11 +91,12 @@ Friend Class fIncSenha
         Me.Top = (VisualBasic6_Support.Screen6.Height - Me.Height) / 2
         Me.Left = (VisualBasic6_Support.Screen6.Width - Me.Width) / 2
 
+        UserIdBox.Text = oLGN.UserId
+
         Try
 
             ' Default minimum is 6; a missing, non-numeric or zero option keeps 6. A value too
-            ' large for Short throws into the empty Catch, leaving 6 and skipping the rest of
-            ' setup.
+            ' large for Short throws into the empty Catch, leaving 6 and skipping the captions.
             iTamSenha = 6
             If oLGN.LGN_fGetOpcaoModulo(9, 1, sValor) Then
                 If IsNumeric6(sValor) Then
@@ -121,8 +122,6 @@ Friend Class fIncSenha
             End If
 
             sSenha = ""
-
-            UserIdBox.Text = oLGN.UserId
 
         Catch excThrown As Exception
 

@@ -587,6 +587,7 @@ TrataErro:
 		If lPosIni > 0 Then
 			lPosIni = lPosIni + 4
 			lPosFim = InStr(lPosIni, pConectStr, ";")
+			If lPosFim = 0 Then lPosFim = VB6Methods.Len6(pConectStr) + 1
 			mlocODBCUsrId = Mid(pConectStr, lPosIni, lPosFim - lPosIni)
 		End If
 		
