@@ -75,7 +75,6 @@ Public Class CRGerenciadorLogin
 
         Dim lRet As Short
         Dim oPerfil As New CRPerfil
-        Dim LoginGerenInterno As o77Login
 
         If fMakeConexao() Then
             If mCon Is Nothing Then
@@ -85,9 +84,7 @@ Public Class CRGerenciadorLogin
 
             mUsuarioAtual = oLGN.UserId
 
-            LoginGerenInterno = oLGN
-
-            With LoginGerenInterno
+            With oLGN
                 .Conexao = mCon
                 .TipoBD = mTipoBD
                 .UserId = pUserID
@@ -138,7 +135,6 @@ CR_Erro:
 
         Dim lRet As Short
         Dim oPerfil As New CRPerfil
-        Dim LoginGerenInterno As o77Login
 
         If fMakeConexao() Then
             oPerfil = Nothing
@@ -149,9 +145,7 @@ CR_Erro:
 
             If mUsuarioAtual = "" Then mUsuarioAtual = oLGN.UserId
 
-            LoginGerenInterno = oLGN
-
-            With LoginGerenInterno
+            With oLGN
                 .Conexao = mCon
                 .TipoBD = mTipoBD
                 .UserId = pUserID
@@ -190,7 +184,6 @@ CR_Erro:
     Public Sub CR_SalvaHistSenha(ByRef pusuario, ByRef pSenha)
 
         If fMakeConexao() Then
-            Dim oLogin As New o77Login
             oLGN.LGN_SalvamentoSenha(UCase(pusuario), pSenha)
         End If
 
@@ -268,7 +261,6 @@ CR_Erro:
             CR_ValidaSenha = False
             Exit Function
         End If
-        Dim oLogin As New o77Login
         CR_ValidaSenha = oLGN.LGN_fChecaSenha(pSenha)
     End Function
     Public Function CR_SenhaJaFoiUsada(ByVal pusuario As String, ByVal pSenha As String) As Boolean
@@ -278,7 +270,6 @@ CR_Erro:
             Exit Function
         End If
 
-        Dim oLogin As New o77Login
         CR_SenhaJaFoiUsada = oLGN.LGN_fSenhaJaFoiUsada(UCase(pusuario), pSenha)
 
     End Function
@@ -289,7 +280,6 @@ CR_Erro:
             CR_ComparaSenhas = False
             Exit Function
         End If
-        Dim oLogin As New o77Login
         CR_ComparaSenhas = oLGN.LGN_fComparaSenhas(pSenha1, pSenha2, 1)
 
     End Function
@@ -304,8 +294,7 @@ CR_Erro:
                 lRet = oErr.CR_ExibeErros(1005, "", 16, "Valida SysAdmin", 1)
                 Exit Function
             End If
-            Dim oLogin As o77Login = oLGN
-            With oLogin
+            With oLGN
                 .Conexao = mCon
                 .TipoBD = mTipoBD
 

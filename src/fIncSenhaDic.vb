@@ -91,6 +91,5 @@ Friend Class fIncSenhaDic
 	End Sub
 	
     Private Sub Form_Unload(ByRef Cancel As Short) Handles MyBase.Unload
-        Exit Sub
     End Sub
 End Class

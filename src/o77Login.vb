@@ -31,7 +31,6 @@ Friend Class o77Login
 	
 	Public Sub New()
 		MyBase.New()
-		Exit Sub
 	End Sub
 	Friend Function LGN_fGravaAcessoAtual(ByVal pUsrID As String) As Boolean
 		On Error GoTo TrataErro
