@@ -36,7 +36,7 @@ Friend Class o77Login
 		On Error GoTo TrataErro
 		Dim lQry As String
 		Dim lRc As ADODB.Recordset
-		Dim lDataAteral As String = ""
+		Dim lDataAnterior As String = ""
 		Dim lHoraAnterior As String = ""
 		Dim lEstacaoAnterior As String = ""
 		Dim lTentativasAnterior As Short
@@ -70,9 +70,9 @@ Friend Class o77Login
 		
 		If Not lRc.EOF Then
 			If VB6VariantMethods.IsNull6(lRc.Fields("DataAcessoAtu").Value) Then
-				lDataAteral = ""
+				lDataAnterior = ""
 			Else
-				lDataAteral = lRc.Fields("DataAcessoAtu").Value
+				lDataAnterior = lRc.Fields("DataAcessoAtu").Value
 			End If
 			
 			If VB6VariantMethods.IsNull6(lRc.Fields("HoraAcessoAtu").Value) Then
@@ -94,7 +94,7 @@ Friend Class o77Login
 			End If
 			
 			lQry = "UPDATE SIS_USUARIO "
-			lQry = lQry & "SET DataAcessoAnt=@" & lDataAteral
+			lQry = lQry & "SET DataAcessoAnt=@" & lDataAnterior
 			lQry = lQry & ",HoraAcessoAnt=$[" & lHoraAnterior
 			lQry = lQry & "],EstacaoAcessoAnt=$[" & lEstacaoAnterior
 			lQry = lQry & "],TentativasSemSucessoAnt=%" & CStr(lTentativasAnterior)
@@ -139,7 +139,7 @@ TrataErro:
 		On Error GoTo TrataErro
 		Dim lQry As String
 		Dim lRc As ADODB.Recordset
-		Dim lDataAteral As String = ""
+		Dim lDataAnterior As String = ""
 		Dim lHoraAnterior As String = ""
 		Dim lEstacaoAnterior As String = ""
 		Dim lTentativasAnterior As Short
@@ -161,9 +161,9 @@ TrataErro:
 		If lRc.EOF Then
 		Else
 			If VB6VariantMethods.IsNull6(lRc.Fields("DataAcessoAtu").Value) Then
-				lDataAteral = ""
+				lDataAnterior = ""
 			Else
-				lDataAteral = lRc.Fields("DataAcessoAtu").Value
+				lDataAnterior = lRc.Fields("DataAcessoAtu").Value
 			End If
 			
 			If VB6VariantMethods.IsNull6(lRc.Fields("HoraAcessoAtu").Value) Then
@@ -185,7 +185,7 @@ TrataErro:
 			End If
 			
 			lQry = "UPDATE SIS_ADMIN "
-			lQry = lQry & "SET DataAcessoAnt=@" & lDataAteral
+			lQry = lQry & "SET DataAcessoAnt=@" & lDataAnterior
 			lQry = lQry & ",HoraAcessoAnt=$[" & lHoraAnterior
 			lQry = lQry & "],EstacaoAcessoAnt=$[" & lEstacaoAnterior
 			lQry = lQry & "],TentativasSemSucessoAnt=%" & CStr(lTentativasAnterior)
@@ -1354,63 +1354,63 @@ TrataErro:
 	Friend Function LGN_fEncriptaSenha(ByVal pSenha As String) As String
 		On Error Resume Next
 		
-		Dim lSenhaCript As String = ""
+		Dim lCaractValidos As String = ""
 		Dim lDcodigo As String = ""
-		Dim lTentativas As Short
+		Dim lPosicao As Short
 		Dim lAtualCaract As String = ""
 		Dim lAcertou As Short
-		Dim lTamSenha As String = ""
+		Dim lSenhaEnc As String = ""
 		Dim lInd As Short
 		
 		If pSenha = "" Then
 			LGN_fEncriptaSenha = ""
 			Exit Function
 		End If
-		lSenhaCript = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
+		lCaractValidos = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
 		lDcodigo = "wZAn0jYaB9oXxCb1WkpD8cVyEq2UldF7rTzGe3SmsH6fRIt4QgJ5uPKhOLvNMi"
 		
-		lTamSenha = ""
+		lSenhaEnc = ""
 		
-		For lTentativas = 1 To VB6Methods.Len6(pSenha)
-			lAtualCaract = Mid(pSenha, lTentativas, 1)
+		For lPosicao = 1 To VB6Methods.Len6(pSenha)
+			lAtualCaract = Mid(pSenha, lPosicao, 1)
 			lAcertou = 0
-			For lInd = 1 To VB6Methods.Len6(lSenhaCript)
-				If Mid(lSenhaCript, lInd, 1) = lAtualCaract Then
-					lTamSenha = lTamSenha & Mid(lDcodigo, lInd, 1)
+			For lInd = 1 To VB6Methods.Len6(lCaractValidos)
+				If Mid(lCaractValidos, lInd, 1) = lAtualCaract Then
+					lSenhaEnc = lSenhaEnc & Mid(lDcodigo, lInd, 1)
 					lAcertou = 1
-					lInd = VB6Methods.Len6(lSenhaCript) + 1
+					lInd = VB6Methods.Len6(lCaractValidos) + 1
 				End If
 			Next lInd
 			If lAcertou = 0 Then
-				lTamSenha = ""
+				lSenhaEnc = ""
 				Exit For
 			End If
-		Next lTentativas
+		Next lPosicao
 		
-		LGN_fEncriptaSenha = lTamSenha
+		LGN_fEncriptaSenha = lSenhaEnc
 	End Function
 	
 	Friend Function LGN_fEncriptaSenha25(ByVal pSenha As String) As String
-		Dim lSenhaCript As String = ""
+		Dim lCaractValidos As String = ""
 		Dim lDcodigo As String = ""
-		Dim lTentativas As Short
+		Dim lPosicao As Short
 		Dim lAtualCaract As String = ""
 		Dim lAcertou As Short
-		Dim lTamSenha As String = ""
+		Dim lSenhaEnc As String = ""
 		Dim lInd As Short
 		Dim lCarac As Short
 		Dim lRestante(25) As String
 		Dim lInseriuOk As Boolean
 		Dim lNroPosi As Short
 		Dim lTpSenha As String = ""
-		Dim lTamMod As Short
+		Dim lSenhaForte As Short
 		
 		On Error Resume Next
 		If LGN_fGetOpcaoModulo(9, 8, lTpSenha) Then
 			If lTpSenha = "1" Then
-				lTamMod = 1
+				lSenhaForte = 1
 			Else
-				lTamMod = 0
+				lSenhaForte = 0
 			End If
 		End If
 		
@@ -1419,94 +1419,94 @@ TrataErro:
 			Exit Function
 		End If
 		
-		lTentativas = VB6Methods.Len6(pSenha) ' tamanho da senha a ser encriptada
-		lRestante(1) = VB6VariantMethods.Chr6(71 - lTentativas) ' calcula qual caractere depois do Z
+		lPosicao = VB6Methods.Len6(pSenha) ' tamanho da senha a ser encriptada
+		lRestante(1) = VB6VariantMethods.Chr6(71 - lPosicao) ' calcula qual caractere depois do Z
 		
-		If lTamMod = 1 Then
-			lSenhaCript = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ!@#$%&*\/:;.=+-^~|"
+		If lSenhaForte = 1 Then
+			lCaractValidos = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ!@#$%&*\/:;.=+-^~|"
 			lDcodigo = "wZAn0jYaB9oXxCb1WkpD8cVyEq2UldF7rTzGe3SmsH6fRIt4QgJ5uPKhOLvNMiOpTre8cxW0yPqAzDkG"
 		Else
-			lSenhaCript = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
+			lCaractValidos = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
 			lDcodigo = "wZAn0jYaB9oXxCb1WkpD8cVyEq2UldF7rTzGe3SmsH6fRIt4QgJ5uPKhOLvNMi"
 		End If
 		
-		lTamSenha = ""
+		lSenhaEnc = ""
 		
-		For lTentativas = 1 To VB6Methods.Len6(pSenha)
-			lAtualCaract = Mid(pSenha, lTentativas, 1)
+		For lPosicao = 1 To VB6Methods.Len6(pSenha)
+			lAtualCaract = Mid(pSenha, lPosicao, 1)
 			lAcertou = 0
-			For lInd = 1 To VB6Methods.Len6(lSenhaCript)
-				If Mid(lSenhaCript, lInd, 1) = lAtualCaract Then
-					lTamSenha = lTamSenha & Mid(lDcodigo, lInd, 1)
+			For lInd = 1 To VB6Methods.Len6(lCaractValidos)
+				If Mid(lCaractValidos, lInd, 1) = lAtualCaract Then
+					lSenhaEnc = lSenhaEnc & Mid(lDcodigo, lInd, 1)
 					lAcertou = 1
-					lInd = VB6Methods.Len6(lSenhaCript) + 1
+					lInd = VB6Methods.Len6(lCaractValidos) + 1
 				End If
 				VB6Methods.DoEvents6()
 			Next lInd
 			If lAcertou = 0 Then
-				lTamSenha = ""
+				lSenhaEnc = ""
 				Exit For
 			End If
 			VB6Methods.DoEvents6()
-		Next lTentativas
+		Next lPosicao
 		
 		lNroPosi = 3
-		If lTamSenha <> "" Then
+		If lSenhaEnc <> "" Then
 			Randomize()
-			For lTentativas = 2 To 24
+			For lPosicao = 2 To 24
 				lInseriuOk = False
 				
 				While Not lInseriuOk
 					lCarac = CShort(64 + (Rnd() * 100))
 					If VB6VariantMethods.Chr6(lCarac) >= "A" And VB6VariantMethods.Chr6(lCarac) <= "Z" Then
-						lRestante(lTentativas) = VB6VariantMethods.Chr6(lCarac)
+						lRestante(lPosicao) = VB6VariantMethods.Chr6(lCarac)
 						lInseriuOk = True
 					End If
 				End While 
 				VB6Methods.DoEvents6()
-			Next lTentativas
+			Next lPosicao
 			
 			' adiciona a senha random
 			lNroPosi = 3
-			For lTentativas = 1 To VB6Methods.Len6(lTamSenha)
-				lRestante(lNroPosi) = Mid(lTamSenha, lTentativas, 1)
+			For lPosicao = 1 To VB6Methods.Len6(lSenhaEnc)
+				lRestante(lNroPosi) = Mid(lSenhaEnc, lPosicao, 1)
 				lNroPosi = lNroPosi + 2
-			Next lTentativas
-			lTamSenha = ""
+			Next lPosicao
+			lSenhaEnc = ""
 			
-			For lTentativas = 1 To 25
-				lTamSenha = lTamSenha & lRestante(lTentativas)
-			Next lTentativas
+			For lPosicao = 1 To 25
+				lSenhaEnc = lSenhaEnc & lRestante(lPosicao)
+			Next lPosicao
 			
 		End If
 		
-		LGN_fEncriptaSenha25 = lTamSenha
+		LGN_fEncriptaSenha25 = lSenhaEnc
 	End Function
 	
 	'Retorna falso se a comparação foi negativa - msg +> errMod=1032
 	Friend Function LGN_fComparaSenhas(ByVal pSenha1 As String, ByVal pSenha2 As String, Optional ByVal pQuiet As Short = 0) As Boolean
 		On Error GoTo TrataErro
-		Dim lFtr2 As String
-		Dim lTentativas As Short
+		Dim lPrimCaract As String
+		Dim lPosicao As Short
 		Dim lQtdCaract As Short
 		Dim lSenha1 As String = ""
 		Dim lSenha2 As String = ""
 		Dim lRetorno As Short
 		
 		' Compara somente a senha
-		lFtr2 = Left(pSenha1, 1)
+		lPrimCaract = Left(pSenha1, 1)
 		LGN_fComparaSenhas = False
-		lQtdCaract = (71 - Asc(lFtr2)) * 2 + 1
-		For lTentativas = 3 To lQtdCaract Step 2
-			lSenha1 = lSenha1 & Mid(pSenha1, lTentativas, 1)
-		Next lTentativas
+		lQtdCaract = (71 - Asc(lPrimCaract)) * 2 + 1
+		For lPosicao = 3 To lQtdCaract Step 2
+			lSenha1 = lSenha1 & Mid(pSenha1, lPosicao, 1)
+		Next lPosicao
 		VB6Methods.DoEvents6()
-		lFtr2 = Left(pSenha2, 1)
-		lQtdCaract = (71 - Asc(lFtr2)) * 2 + 1
+		lPrimCaract = Left(pSenha2, 1)
+		lQtdCaract = (71 - Asc(lPrimCaract)) * 2 + 1
 		lSenha2 = ""
-		For lTentativas = 3 To lQtdCaract Step 2
-			lSenha2 = lSenha2 & Mid(pSenha2, lTentativas, 1)
-		Next lTentativas
+		For lPosicao = 3 To lQtdCaract Step 2
+			lSenha2 = lSenha2 & Mid(pSenha2, lPosicao, 1)
+		Next lPosicao
 		VB6Methods.DoEvents6()
 		
 		If lSenha1 <> lSenha2 Then
@@ -1527,85 +1527,85 @@ TrataErro:
 	Friend Function LGN_fChecaSenha(ByVal pSenha As String) As Boolean
 		On Error Resume Next
 		
-		Dim lTentativas As Short
+		Dim lPosicao As Short
 		Dim lQtdCaract As Short
 		Dim lInd As Short
 		Dim lAtualCaract As String = ""
-		Dim lSenhaCript As String = ""
+		Dim lCaractValidos As String = ""
 		Dim lAcertou As Boolean
 		Dim lTpSenha As String = ""
-		Dim lGerenciador As Short
-		Dim J1 As String = ""
-		Dim J2 As String = ""
-		Dim J3 As String = ""
-		Dim J4 As String = ""
-		Dim lterJa1 As Boolean
-		Dim lterJa2 As Boolean
-		Dim lterJa3 As Boolean
-		Dim lterJa4 As Boolean
+		Dim lSenhaForte As Short
+		Dim lDigitos As String = ""
+		Dim lMinusculas As String = ""
+		Dim lMaiusculas As String = ""
+		Dim lEspeciais As String = ""
+		Dim lTemDigito As Boolean
+		Dim lTemMinuscula As Boolean
+		Dim lTemMaiuscula As Boolean
+		Dim lTemEspecial As Boolean
 		Dim lPos As Short
 		Dim lMsgError As String = ""
 		Dim lRetorno As Short
 		
 		If LGN_fGetOpcaoModulo(9, 8, lTpSenha) Then
 			If lTpSenha = "1" Then
-				lGerenciador = 1
+				lSenhaForte = 1
 			Else
-				lGerenciador = 0
+				lSenhaForte = 0
 			End If
 		End If
 		
-		lterJa1 = False
-		lterJa2 = False
-		lterJa3 = False
-		lterJa4 = False
-		If lGerenciador = 1 Then
-			lSenhaCript = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ!@#$%&*\/:;.=+-^~|"
-			J1 = "0123456789"
-			J2 = "abcdefghijklmnopqrstuvwxyz"
-			J3 = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
-			J4 = "!@#$%&*\/:;.=+-^~|"
+		lTemDigito = False
+		lTemMinuscula = False
+		lTemMaiuscula = False
+		lTemEspecial = False
+		If lSenhaForte = 1 Then
+			lCaractValidos = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ!@#$%&*\/:;.=+-^~|"
+			lDigitos = "0123456789"
+			lMinusculas = "abcdefghijklmnopqrstuvwxyz"
+			lMaiusculas = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
+			lEspeciais = "!@#$%&*\/:;.=+-^~|"
 		Else
-			lSenhaCript = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
+			lCaractValidos = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
 		End If
 		
 		lQtdCaract = VB6Methods.Len6(pSenha)
-		For lTentativas = 1 To lQtdCaract
-			lAtualCaract = Mid(pSenha, lTentativas, 1)
+		For lPosicao = 1 To lQtdCaract
+			lAtualCaract = Mid(pSenha, lPosicao, 1)
 			lAcertou = False
-			For lInd = 1 To VB6Methods.Len6(lSenhaCript)
-				If Mid(lSenhaCript, lInd, 1) = lAtualCaract Then
+			For lInd = 1 To VB6Methods.Len6(lCaractValidos)
+				If Mid(lCaractValidos, lInd, 1) = lAtualCaract Then
 					lAcertou = True
-					If lGerenciador = 1 Then
-						If lterJa1 = False Then '   J1
-							lPos = InStr(J1, lAtualCaract)
+					If lSenhaForte = 1 Then
+						If lTemDigito = False Then
+							lPos = InStr(lDigitos, lAtualCaract)
 							If lPos Then
-								lterJa1 = True
+								lTemDigito = True
 							End If
 						End If
-						If lterJa2 = False Then '   J2
-							lPos = InStr(J2, lAtualCaract)
+						If lTemMinuscula = False Then
+							lPos = InStr(lMinusculas, lAtualCaract)
 							If lPos Then
-								lterJa2 = True
+								lTemMinuscula = True
 							End If
 						End If
-						If lterJa3 = False Then '   J3
-							lPos = InStr(J3, lAtualCaract)
+						If lTemMaiuscula = False Then
+							lPos = InStr(lMaiusculas, lAtualCaract)
 							If lPos Then
-								lterJa3 = True
+								lTemMaiuscula = True
 							End If
 						End If
-						If lterJa4 = False Then '   J4
-							lPos = InStr(J4, lAtualCaract)
+						If lTemEspecial = False Then
+							lPos = InStr(lEspeciais, lAtualCaract)
 							If lPos Then
-								lterJa4 = True
+								lTemEspecial = True
 							End If
 						End If
 					End If
 				End If
 			Next lInd
 			If lAcertou = False Then
-				If lGerenciador = 1 Then
+				If lSenhaForte = 1 Then
 					lMsgError = "Caracter inválido na senha! Use somente os caracteres autorizados."
 					VB6Methods.MsgBox6(lMsgError, MsgBoxStyle.Critical, "Crítica")
 				Else
@@ -1615,10 +1615,10 @@ TrataErro:
 				Exit Function
 			End If
 			VB6Methods.DoEvents6()
-		Next lTentativas
+		Next lPosicao
 		
-		If lGerenciador = 1 Then
-			If (lterJa1 = False) Or (lterJa3 = False) Or (lterJa2 = False) Or (lterJa4 = False) Then
+		If lSenhaForte = 1 Then
+			If (lTemDigito = False) Or (lTemMaiuscula = False) Or (lTemMinuscula = False) Or (lTemEspecial = False) Then
 				lMsgError = "A senha não está composta pelos caracteres obrigatórios!"
 				VB6Methods.MsgBox6(lMsgError, MsgBoxStyle.Critical, "Crítica")
 				LGN_fChecaSenha = False
@@ -1897,7 +1897,7 @@ TrataErro:
 	Private Function LGN_fCalculaHashUsuario(ByVal pUsrID As String) As Short
 		On Error GoTo TrataErro
 		Dim lAuxUsrID As String = ""
-		Dim lMsaux As Short
+		Dim lPosicao As Short
 		Dim lRetorno As Short
 		
 		If pUsrID = "" Then
@@ -1914,10 +1914,10 @@ TrataErro:
 		
 		LGN_fCalculaHashUsuario = 0
 		
-		For lMsaux = 1 To 15
-			LGN_fCalculaHashUsuario = LGN_fCalculaHashUsuario + (Asc(Mid(lAuxUsrID, lMsaux, 1)) - 33) * lMsaux
+		For lPosicao = 1 To 15
+			LGN_fCalculaHashUsuario = LGN_fCalculaHashUsuario + (Asc(Mid(lAuxUsrID, lPosicao, 1)) - 33) * lPosicao
 			VB6Methods.DoEvents6()
-		Next lMsaux
+		Next lPosicao
 Final: 
 		Exit Function
 TrataErro: 
