@@ -17,9 +17,9 @@ Friend Class fIncSenhaDic
         ' changes.
         If Len6(txtSenha.Text) < iTamSenha Or Len6(txtSenha.Text) > 10 Then
             If iTamSenha = 10 Then
-                oErr.CR_ExibeErros(-1, "A senha deve ter 10 caracteres!", 16, "Crítica", 2)
+                oErr.CR_ExibeErros(-1, "A senha deve ter 10 caracteres!", vbCritical, "Crítica", 2)
             Else
-                oErr.CR_ExibeErros(-1, "A senha deve ter de " & iTamSenha & " a 10 caracteres!", 16, "Crítica", 2)
+                oErr.CR_ExibeErros(-1, "A senha deve ter de " & iTamSenha & " a 10 caracteres!", vbCritical, "Crítica", 2)
             End If
             txtSenha.SetFocus()
             Exit Sub
@@ -40,7 +40,7 @@ Friend Class fIncSenhaDic
             txtSenha.SetFocus()
             Exit Sub
         ElseIf txtSenha.Text <> txSenhaConf.Text Then
-			oErr.CR_ExibeErros(1042, "", 16, "Crítica", 1)
+			oErr.CR_ExibeErros(1042, "", vbCritical, "Crítica", 1)
 			txtSenha.Text = ""
 			txSenhaConf.Text = ""
 			txtSenha.SetFocus()
@@ -84,8 +84,8 @@ Friend Class fIncSenhaDic
 	End Sub
 	
 	Private Sub Form_QueryUnload(ByRef Cancel As Short, ByRef UnloadMode As Short) Handles MyBase.QueryUnload
-        ' UnloadMode 0 is a close from the control menu, treated like Cancel.
-        If UnloadMode = 0 Then
+        ' A close from the control menu is treated like Cancel.
+        If UnloadMode = vbFormControlMenu Then
             LGN.UsrSenha = ""
         End If
 	End Sub
