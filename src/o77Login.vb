@@ -957,7 +957,7 @@ TrataErro:
 		mlocHabSysAdmin = False
 		Do
 			
-			lRetornoLoc = CShort(CR_fGetParametrosSistema(0, "", 0, 6, lRetorno))
+			lRetornoLoc = CR_fGetParametrosSistema(0, "", 0, 6, lRetorno)
 			If lRetorno = "CST0139" Or lRetorno = "CST0106" Then
 				fLogin.UserIdTextBox.MaxLength = 64
 			End If
